@@ -1,7 +1,7 @@
 Option Compare Text
 Imports Foxtable
 
-Public Module UserCode
+Partial Public Module UserCode
 
     Public Sub AfterLoad_01963087(ByVal e As Foxtable.FormEventArgs)
         '自动搜索显示旅行社

@@ -2,7 +2,7 @@ Option Compare Text
 Imports System.Drawing
 Imports Foxtable
 
-Public Module UserCode
+Partial Public Module UserCode
     Public Sub AfterOpenProject()
         GlobalProperties.Forms("用户登录").Open(Int32.MaxValue, Int32.MaxValue)
         GlobalProperties.BaseMainForm.Visible = False
