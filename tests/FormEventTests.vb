@@ -86,4 +86,19 @@ Public Class FormEventTests
         Project.Open("open 地接", "new", "set 公司名 甲", "new", "set 公司名 乙", "row 0", "Click_c111ac22")
         Assert.Equal({"乙"}, GlobalProperties.Tables("地接").Rows().Select(Function(r) r("公司名")))
     End Sub
+
+    <Fact>
+    Public Sub ReportHoldsTheTablesRowsAndIsRewritten()
+        Dim output = Project.Open("open 地接", "new", "open 地接.预定地接", "new", "open 地接.预定行程", "new", "set 日期 2026-05-01",
+                                  "set 接待安排 接机", "new", "set 日期 2026-05-02", "set 接待安排 送机", "Click_e94c2bc1", "Click_e94c2bc1")
+        Dim report = Path.Combine(Project.Folder, "Reports", "cttz.xls")
+        Assert.Contains("Excel shows " & Project.Folder & "/Reports\cttz.xls", output)
+        Using file = IO.File.OpenRead(report)
+            Dim sheet = New NPOI.HSSF.UserModel.HSSFWorkbook(file).GetSheetAt(0)
+            Dim text = Function(r As Integer, c As Integer) sheet.GetRow(r).GetCell(c).StringCellValue
+            Assert.Equal({"", "日期", "2026-05-01", "2026-05-02"}, {text(0, 0), text(1, 0), text(2, 0), text(3, 0)})
+            Assert.Equal({"接待安排", "接机", "送机"}, {text(1, 1), text(2, 1), text(3, 1)})
+            Assert.Null(sheet.GetRow(4))
+        End Using
+    End Sub
 End Class
