@@ -10,7 +10,7 @@ Public Class Named(Of T)
 End Class
 
 Public Class GlobalHandler
-    Public PrepareEdit, DrawCell, AfterLoad, DoubleClick, DataColChanged As Boolean
+    Public ChangeEdit, DrawCell, AfterLoad, DoubleClick, DataColChanged As Boolean
 End Class
 
 Public Class DataTable

@@ -32,6 +32,7 @@ Public Class TreeViewEventArgs
 End Class
 
 Public Class LoadEventArgs
+    Public Table As Table
 End Class
 
 Public Class DataColEventArgs

@@ -75,7 +75,7 @@ Public Module Host
             Case "open"
                 table = Tables(arg)
                 CurrentTable = table
-                If table.DataTable.GlobalHandler.AfterLoad Then Raise("AfterLoad", New LoadEventArgs)
+                If table.DataTable.GlobalHandler.AfterLoad Then Raise("AfterLoad", New LoadEventArgs With {.Table = table})
                 If MainTable IsNot table Then
                     MainTable = table
                     Raise("MainTableChanged")
@@ -86,7 +86,7 @@ Public Module Host
                 table.AddNew()
             Case "set"
                 Dim text = If(words.Length > 2, words(2), "")
-                Raise("ChangeEdit", New ChangeEditEventArgs With {.Col = table.Cols(words(1)), .Row = table.Current, .Text = text})
+                If table.DataTable.GlobalHandler.ChangeEdit Then Raise("ChangeEdit", New ChangeEditEventArgs With {.Col = table.Cols(words(1)), .Row = table.Current, .Text = text})
                 table.Current(words(1)) = If(text = "", Nothing, text)
             Case "dbl"
                 If table.DataTable.GlobalHandler.DoubleClick Then Raise("DoubleClick", New RowColEventArgs With {.Table = table})

@@ -41,7 +41,7 @@ Public Class FormEventTests
         Project.Open("open 车队", "new", "set 省份 上海", "set 公司名 大众", "set 车队id 3", "new", "set 省份 江苏", "set 公司名 大众",
                      "set 车队id 4", "AfterLoad_4fb3b747", "open 地接", "new", "open 预定车辆", "new", "open 地接",
                      "NodeMouseClick_aa4b0ed9 江苏\大众")
-        Assert.Equal({"大众", 3}, {Current("预定车辆")("公司名"), Current("预定车辆")("车队id")})
+        Assert.Equal({"大众", 4}, {Current("预定车辆")("公司名"), Current("预定车辆")("车队id")})
         Assert.Null(Current("地接")("公司名"))
 
         For Each typed In {"open 旅行社", "new", "set 省份 北京", "set 公司名 国旅", "set 旅行社id 9", "AfterLoad_01963087",

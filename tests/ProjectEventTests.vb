@@ -51,5 +51,7 @@ Public Class ProjectEventTests
         Assert.Equal({320D, 20D, 120D}, {tour("预总景费"), tour("总回扣"), tour("总加点")})
         Host.Run("set 选择景点")
         Assert.Equal(0D, tour("预总景费"))
+        Host.Run("set 选择景点 A-50,B-")
+        Assert.Equal(200D, tour("预总景费"))
     End Sub
 End Class

@@ -234,9 +234,9 @@ Partial Public Module UserCode
             strs = str.Split("\")    '分解字符串，变为数组
             r = GlobalProperties.CurrentTable.Current   '获取当前行对象
             dr = GlobalProperties.DataTables("旅行社").Find("省份 = '" & strs(0).Replace("'", "''") & "' And 公司名 = '" & strs(1).Replace("'", "''") & "'", "", 0)
-            ' Fields are written only when the current table is 地接; from any other table the click
-            ' just closes the dropdown.
-            If GlobalProperties.CurrentTable.Name = "地接" Then
+            ' Fields are written only when the current table is 地接 and the agency is found; otherwise
+            ' the click just closes the dropdown.
+            If GlobalProperties.CurrentTable.Name = "地接" AndAlso dr IsNot Nothing Then
                 r("公司名") = dr("公司名")
                 r("旅行社id") = dr("旅行社id")
                 e.Form.DropDownBox.Value = r("公司名")   '为下拉控件赋值，在这设置TreeView的值可以自动绑定到表格中
@@ -254,9 +254,7 @@ Partial Public Module UserCode
             strs = str.Split("\")    '分解字符串，变为数组
             ' This writes to the current row of 预定车辆, not to the table that has focus.
             r = GlobalProperties.Tables("预定车辆").Current   '获取当前行对象
-            ' Only the company name is matched and the province is ignored. If two provinces list
-            ' the same name, the first row found wins.
-            dr = GlobalProperties.DataTables("车队").Find("公司名 ='" & strs(1).Replace("'", "''") & "'", "", 0)
+            dr = GlobalProperties.DataTables("车队").Find("省份 = '" & strs(0).Replace("'", "''") & "' And 公司名 ='" & strs(1).Replace("'", "''") & "'", "", 0)
             If dr IsNot Nothing Then
                 r("公司名") = dr("公司名")
                 r("车队id") = dr("车队id")
@@ -297,7 +295,7 @@ Partial Public Module UserCode
 
     Public Sub Click_c111ac22(ByVal e As Foxtable.ControlEventArgs)
         ' Deletes the current row of whichever table has focus, without asking for confirmation.
-        GlobalProperties.CurrentTable.Current.Delete()
+        If GlobalProperties.CurrentTable.Current IsNot Nothing Then GlobalProperties.CurrentTable.Current.Delete()
     End Sub
 
     Public Sub Click_ce94573a(ByVal e As Foxtable.ControlEventArgs)

@@ -65,7 +65,7 @@ Partial Public Module UserCode
             '* 如下代码行将指定的事件指派给所有的表，您可以按需要复制代码，然后
             '* 指定其他事件，或删除不需要的事件。
             '*'/'
-            T.GlobalHandler.PrepareEdit = True
+            T.GlobalHandler.ChangeEdit = True
             T.GlobalHandler.DrawCell = True
             T.GlobalHandler.AfterLoad = True
             T.GlobalHandler.DoubleClick = True
@@ -81,11 +81,12 @@ Partial Public Module UserCode
             Dim result As Integer
             ' Each comma-separated item is read as name-price, and the price is multiplied by
             ' 人数_大. For example, "A-50,B-30" with 人数_大 of 4 gives (50+30)*4 = 320. Items without a
-            ' dash add nothing, so an empty text gives 0.
+            ' dash add nothing, so an empty text gives 0, and a price still being typed counts as its
+            ' leading digits ("B-" as 0).
             For Each s As String In str.Split(",")
                 ss = s.Split("-")
                 If ss.Length > 1 Then
-                    result = result + CInt(ss(1)) * e.Row("人数_大")
+                    result = result + CInt(Val(ss(1))) * e.Row("人数_大")
                 End If
             Next
             e.Row("预总景费") = result
@@ -98,7 +99,7 @@ Partial Public Module UserCode
                 ss = s.Split("-")
                 If ss.Length > 1 Then
                     ' Same name-price rule as 选择景点, stored in 总回扣.
-                    result = result + CInt(ss(1)) * e.Row("人数_大")
+                    result = result + CInt(Val(ss(1))) * e.Row("人数_大")
                 End If
             Next
             e.Row("总回扣") = result
@@ -112,7 +113,7 @@ Partial Public Module UserCode
                 ss = s.Split("-")
                 If ss.Length > 1 Then
                     ' Same name-price rule as 选择景点, stored in 总加点.
-                    result = result + CInt(ss(1)) * e.Row("人数_大")
+                    result = result + CInt(Val(ss(1))) * e.Row("人数_大")
                 End If
             Next
             e.Row("总加点") = result
@@ -120,10 +121,10 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub AfterLoad(ByVal e As Foxtable.LoadEventArgs)
-        Dim RowT As Table = GlobalProperties.CurrentTable
+        Dim RowT As Table = e.Table
         Dim T As Col
         For Each T In RowT.Cols
-            ' Same header rule, applied to the current table after each load.
+            ' Same header rule, applied to the loaded table after each load.
             If T.DataCol.Expression <> Nothing Or T.DataCol.AllowEdit = False Then
                 RowT.SetHeaderCellBackColor(T.Name, Color.Red, 0)
                 RowT.SetHeaderCellForeColor(T.Name, Color.Yellow, 0)
