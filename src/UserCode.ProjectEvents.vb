@@ -7,14 +7,14 @@ Partial Public Module UserCode
         GlobalProperties.Forms("用户登录").Open(Int32.MaxValue, Int32.MaxValue)
         GlobalProperties.BaseMainForm.Visible = False
 
-        Dim RowT As Table = GlobalProperties.Tables("地接")
-        Dim T As Col
-        For Each T In RowT.Cols
+        Dim T As Table = GlobalProperties.Tables("地接")
+        Dim c As Col
+        For Each c In T.Cols
             ' Columns with an expression or with editing turned off get red headers with yellow
             ' text.
-            If T.DataCol.Expression <> Nothing Or T.DataCol.AllowEdit = False Then
-                RowT.SetHeaderCellBackColor(T.Name, Color.Red, 0)
-                RowT.SetHeaderCellForeColor(T.Name, Color.Yellow, 0)
+            If c.DataCol.Expression <> Nothing Or c.DataCol.AllowEdit = False Then
+                T.SetHeaderCellBackColor(c.Name, Color.Red, 0)
+                T.SetHeaderCellForeColor(c.Name, Color.Yellow, 0)
             End If
         Next
     End Sub
@@ -121,13 +121,13 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub AfterLoad(ByVal e As Foxtable.LoadEventArgs)
-        Dim RowT As Table = e.Table
-        Dim T As Col
-        For Each T In RowT.Cols
+        Dim T As Table = e.Table
+        Dim c As Col
+        For Each c In T.Cols
             ' Same header rule, applied to the loaded table after each load.
-            If T.DataCol.Expression <> Nothing Or T.DataCol.AllowEdit = False Then
-                RowT.SetHeaderCellBackColor(T.Name, Color.Red, 0)
-                RowT.SetHeaderCellForeColor(T.Name, Color.Yellow, 0)
+            If c.DataCol.Expression <> Nothing Or c.DataCol.AllowEdit = False Then
+                T.SetHeaderCellBackColor(c.Name, Color.Red, 0)
+                T.SetHeaderCellForeColor(c.Name, Color.Yellow, 0)
             End If
         Next
     End Sub
